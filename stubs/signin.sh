@@ -6,10 +6,10 @@ export KRB5_CONFIG=$PWD/stubs/krb5.conf KRB5_KDC_PROFILE=$PWD/stubs/kdc.conf KRB
 if [ ! -f /tmp/pingip-krb5/principal ]; then
     mkdir -p /tmp/pingip-krb5
     kdb5_util create -s -P pingip-master >/dev/null
-    kadmin.local -q "addprinc -randkey $(id -un)" >/dev/null
-    kadmin.local -q "ktadd -k /tmp/pingip-krb5/user.keytab $(id -un)" >/dev/null
-    kadmin.local -q "addprinc -randkey MSSQLSvc/localhost" >/dev/null
-    kadmin.local -q "addprinc -randkey MSSQLSvc/localhost:14330" >/dev/null
+    kadmin.local -q "addprinc -randkey $(id -un)" >/dev/null 2>&1
+    kadmin.local -q "ktadd -k /tmp/pingip-krb5/user.keytab $(id -un)" >/dev/null 2>&1
+    kadmin.local -q "addprinc -randkey MSSQLSvc/localhost" >/dev/null 2>&1
+    kadmin.local -q "addprinc -randkey MSSQLSvc/localhost:14330" >/dev/null 2>&1
 fi
 pgrep -x krb5kdc >/dev/null || krb5kdc
 kinit -k -t /tmp/pingip-krb5/user.keytab "$(id -un)"
