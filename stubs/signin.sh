@@ -11,5 +11,5 @@ if [ ! -f /tmp/pingip-krb5/principal ]; then
     kadmin.local -q "addprinc -randkey MSSQLSvc/localhost" >/dev/null 2>&1
     kadmin.local -q "addprinc -randkey MSSQLSvc/localhost:14330" >/dev/null 2>&1
 fi
-pgrep -x krb5kdc >/dev/null || krb5kdc
+kill -0 "$(cat /tmp/pingip-krb5/kdc.pid 2>/dev/null)" 2>/dev/null || krb5kdc -P /tmp/pingip-krb5/kdc.pid
 kinit -k -t /tmp/pingip-krb5/user.keytab "$(id -un)"
