@@ -9,17 +9,15 @@ Public Class WizardTests
     Implements IDisposable
 
     Private Const ServerName As String = "localhost,14330"
-    Private Shared ReadOnly Listening As Boolean = StartStandIn()
     Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
     Private ReadOnly Shown As New List(Of String)
     Private Reply As DialogResult = DialogResult.OK
     Private WithEvents Answerer As New System.Windows.Forms.Timer With {.Interval = 20}
     Private Form As wizfrm
 
-    Private Shared Function StartStandIn() As Boolean
+    Shared Sub New()
         SqlServer.Server.Listen(14330)
-        Return True
-    End Function
+    End Sub
 
     Public Sub New()
         Directory.CreateDirectory(Folder)
