@@ -262,65 +262,75 @@ Public Class wizfrm
 
     Private Function thrdstep()
         Dim mycon As New SqlConnection("Server=" & GlobalVariables.defultservername & ";Database=master;Integrated Security=SSPI")
-        Dim command As New SqlCommand("CREATE DATABASE PingIPDB ", mycon)
-        Dim dbCount As Byte = 0
-        Dim command1 As New SqlCommand("SELECT case when exists (select 1 from sys.Databases where Name = @DbName) then 1 else 0 end as DbExists", mycon)
-        command1.Parameters.AddWithValue("@DbName", "PingIPDB")
-        ' The same open connection is used for CREATE DATABASE when the check returns 0.
-        mycon.Open()
-        dbCount = command1.ExecuteScalar()
-        If dbCount = 1 Then
-            If mycon.State = ConnectionState.Open Then
-                mycon.Close()
-
-            End If
-        Else
-
-            command.ExecuteNonQuery()
-            If mycon.State = ConnectionState.Open Then
-                mycon.Close()
-
-            End If
-        End If
-        ' PingIPDB exists by this point, so this connection can target it directly.
+        ' It opens only after PingIPDB exists, so it can target it directly.
         Dim mycon1 As New SqlConnection("Server=" & GlobalVariables.defultservername & ";Database=PingIPDB;Integrated Security=SSPI")
-        Dim comtbl As New SqlCommand("select case when exists((select * from information_schema.tables where table_name = 'IPs')) then 1 else 0 end", mycon1)
-        ' Compname holds up to 30 characters and Compip up to 20; Status is never set here, so it
-        ' stays NULL.
-        Dim comtbl1 As New SqlCommand("CREATE TABLE IPs (Id int IDENTITY, Compname VARCHAR(30), Compip VARCHAR(20), Status int)", mycon1)
+        Try
+            Dim command As New SqlCommand("CREATE DATABASE PingIPDB ", mycon)
+            Dim dbCount As Byte = 0
+            Dim command1 As New SqlCommand("SELECT case when exists (select 1 from sys.Databases where Name = @DbName) then 1 else 0 end as DbExists", mycon)
+            command1.Parameters.AddWithValue("@DbName", "PingIPDB")
+            ' The same open connection is used for CREATE DATABASE when the check returns 0.
+            mycon.Open()
+            dbCount = command1.ExecuteScalar()
+            If dbCount = 1 Then
+                If mycon.State = ConnectionState.Open Then
+                    mycon.Close()
 
-        mycon1.Open()
-        Dim tblnum As Byte = 0
-        tblnum = comtbl.ExecuteScalar()
-        If tblnum = 1 Then
+                End If
+            Else
 
-        Else
+                command.ExecuteNonQuery()
+                If mycon.State = ConnectionState.Open Then
+                    mycon.Close()
 
-            comtbl1.ExecuteNonQuery()
+                End If
+            End If
+            Dim comtbl As New SqlCommand("select case when exists((select * from information_schema.tables where table_name = 'IPs')) then 1 else 0 end", mycon1)
+            ' Compname holds up to 30 characters and Compip up to 20; Status is never set here, so it
+            ' stays NULL.
+            Dim comtbl1 As New SqlCommand("CREATE TABLE IPs (Id int IDENTITY, Compname VARCHAR(30), Compip VARCHAR(20), Status int)", mycon1)
 
-        End If
-        ' Every finish empties IPs and resets its identity, so the table holds only the three
-        ' entries from this run.
-        Dim cleardata As New SqlCommand("TRUNCATE TABLE IPs", mycon1)
-        cleardata.ExecuteNonQuery()
+            mycon1.Open()
+            Dim tblnum As Byte = 0
+            tblnum = comtbl.ExecuteScalar()
+            If tblnum = 1 Then
 
-        Dim mycomD1 As New SqlCommand("INSERT INTO IPs(Compname, Compip) VALUES(@Compname, @Compip)", mycon1)
-        mycomD1.Parameters.AddWithValue("@Compname", data_sql(0, 0))
-        mycomD1.Parameters.AddWithValue("@Compip", data_sql(0, 1))
-        Dim mycomD2 As New SqlCommand("INSERT INTO IPs(Compname, Compip) VALUES(@Compname, @Compip)", mycon1)
-        mycomD2.Parameters.AddWithValue("@Compname", data_sql(1, 0))
-        mycomD2.Parameters.AddWithValue("@Compip", data_sql(1, 1))
-        Dim mycomD3 As New SqlCommand("INSERT INTO IPs(Compname, Compip) VALUES(@Compname, @Compip)", mycon1)
-        mycomD3.Parameters.AddWithValue("@Compname", data_sql(2, 0))
-        mycomD3.Parameters.AddWithValue("@Compip", data_sql(2, 1))
+            Else
 
-        mycomD1.ExecuteNonQuery()
-        mycomD2.ExecuteNonQuery()
-        mycomD3.ExecuteNonQuery()
-        If mycon1.State = ConnectionState.Open Then
-            mycon1.Close()
+                comtbl1.ExecuteNonQuery()
 
-        End If
+            End If
+            ' Every finish empties IPs and resets its identity, so the table holds only the three
+            ' entries from this run.
+            Dim cleardata As New SqlCommand("TRUNCATE TABLE IPs", mycon1)
+            cleardata.ExecuteNonQuery()
+
+            Dim mycomD1 As New SqlCommand("INSERT INTO IPs(Compname, Compip) VALUES(@Compname, @Compip)", mycon1)
+            mycomD1.Parameters.AddWithValue("@Compname", data_sql(0, 0))
+            mycomD1.Parameters.AddWithValue("@Compip", data_sql(0, 1))
+            Dim mycomD2 As New SqlCommand("INSERT INTO IPs(Compname, Compip) VALUES(@Compname, @Compip)", mycon1)
+            mycomD2.Parameters.AddWithValue("@Compname", data_sql(1, 0))
+            mycomD2.Parameters.AddWithValue("@Compip", data_sql(1, 1))
+            Dim mycomD3 As New SqlCommand("INSERT INTO IPs(Compname, Compip) VALUES(@Compname, @Compip)", mycon1)
+            mycomD3.Parameters.AddWithValue("@Compname", data_sql(2, 0))
+            mycomD3.Parameters.AddWithValue("@Compip", data_sql(2, 1))
+
+            mycomD1.ExecuteNonQuery()
+            mycomD2.ExecuteNonQuery()
+            mycomD3.ExecuteNonQuery()
+            If mycon1.State = ConnectionState.Open Then
+                mycon1.Close()
+
+            End If
+        Catch ex As Exception
+            ' The finish step did not store the data: say why, and Cancel asks again before closing.
+            MessageBox.Show(ex.Message)
+            Label3.BackColor = Color.Red
+            Button3.Text = "Cancel"
+        Finally
+            mycon.Dispose()
+            mycon1.Dispose()
+        End Try
     End Function
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
         ' The text is "close" only after the finish step has stored the data, so no confirmation

@@ -4,7 +4,7 @@ Imports System.Threading
 
 ' The wizard as the program makes and shows it, in a folder of its own for MyXML.xml; message boxes
 ' are answered with Reply and their texts kept in Shown. Check Database and Finish talk to the SQL
-' Server stand-in on localhost,14330 (signed in by stubs/signin.sh).
+' Server stand-in on localhost,14330 (signed in by stubs/signin.sh); each test leaves it without PingIPDB.
 Public Class WizardTests
     Implements IDisposable
 
@@ -28,6 +28,7 @@ Public Class WizardTests
     Public Sub Dispose() Implements IDisposable.Dispose
         Answerer.Dispose()
         If Not Form.IsDisposed Then Form.Dispose()
+        SqlServer.Server.Databases.Remove("PingIPDB")
         Directory.Delete(Folder, True)
     End Sub
 
@@ -183,5 +184,19 @@ Public Class WizardTests
             Assert.True(Form.IsDisposed)
         Next
         Assert.Empty(Shown)
+    End Sub
+
+    <Fact>
+    Public Sub Finish_WhenTheServerRejectsARow_ShowsWhyInRedAndKeepsCancel()
+        ToComputers()
+        AddComputers("pc")
+        ' An IPs table of another shape is already in PingIPDB, so the server rejects each row.
+        SqlServer.Server.Databases("PingIPDB") = New Dictionary(Of String, SqlServer.Table)(StringComparer.OrdinalIgnoreCase) From {
+            {"IPs", New SqlServer.Table With {.Columns = New List(Of String) From {"Id", "Name"}}}}
+        Form.Button1.PerformClick()
+        Form.Button1.PerformClick()
+        Assert.StartsWith("Invalid column name 'Compname'.", Assert.Single(Shown))
+        Assert.Equal(Color.Red, Form.Label3.BackColor)
+        Assert.Equal("Cancel", Form.Button3.Text)
     End Sub
 End Class
