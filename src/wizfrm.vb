@@ -208,6 +208,8 @@ Public Class wizfrm
 
                         datatextboxarr(j, i) = New TextBox
                         datatextboxarr(j, i).Visible = True
+                        ' No longer than the IPs columns: 30 for a name, 20 for an IP.
+                        datatextboxarr(j, i).MaxLength = If(i = 0, 30, 20)
                         ' Columns sit 133 pixels apart and rows 25 apart; for example, row 2,
                         ' column 1 lands at (293, 90).
                         datatextboxarr(j, i).Location = New Point(160 + i * 133, 40 + j * 25)
