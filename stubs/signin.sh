@@ -1,5 +1,5 @@
 # Stand-in for Windows sign-in: makes a Kerberos realm on 127.0.0.1 with this user and the
-# service principals that SqlClient asks for (MSSQLSvc/localhost, and MSSQLSvc/localhost,14330
+# service principals that SqlClient asks for (MSSQLSvc/localhost, and MSSQLSvc/localhost:14330
 # for the tests), starts krb5kdc and gets the user's ticket.
 # Source it from the project's root: . stubs/signin.sh
 export KRB5_CONFIG=$PWD/stubs/krb5.conf KRB5_KDC_PROFILE=$PWD/stubs/kdc.conf KRB5CCNAME=FILE:/tmp/pingip-krb5/cc
