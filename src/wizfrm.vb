@@ -9,7 +9,7 @@ Public Class wizfrm
 
     Private Sub wizfrm_Activated(sender As Object, e As EventArgs) Handles Me.Activated
     End Sub
-    Private Sub Form2_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub wizfrm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Me.Text = "Add IPs Wizard"
         Timer1.Interval = 500
         Timer1.Start()
