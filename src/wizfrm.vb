@@ -122,7 +122,7 @@ Public Class wizfrm
                         If (xmlReader.Name = "Server_name") Then
                             ' The reader is closed after the first Server_name, so the loop stops
                             ' there.
-                            TextBox1.Text = xmlReader.ReadInnerXml.ToString
+                            TextBox1.Text = xmlReader.ReadInnerXml
                             xmlReader.Close()
                         End If
                 End Select
